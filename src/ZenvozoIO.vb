@@ -2880,6 +2880,54 @@ Public NotInheritable Class ZenvozoIO
 
 
     ''' <summary>
+    ''' Reads back what SalvaFinPann writes: the pannelli row and the pannMat layers in nr order. A
+    ''' missing table or row leaves the panel as it was.
+    ''' </summary>
+    Private Shared Sub ApriFinPann(ByRef cnn As SQLiteConnection, ByRef pann As ClsParete, ByVal ID As Integer)
+        Try
+            Dim cmd As New SQLiteCommand("SELECT * FROM pannelli WHERE IDfin = @IDfin", cnn)
+            cmd.Parameters.AddWithValue("@IDfin", ID)
+            Dim rd As SQLiteDataReader
+
+            rd = cmd.ExecuteReader
+            If rd.HasRows = True Then
+                rd.Read()
+                With pann
+                    .descr = rd("descr").ToString
+                    .Spess = rd("spess")
+                    .MassaSup = rd("massaSup")
+                    .U = rd("U")
+                    .Item(0) = rd("area")
+                End With
+            End If
+            rd.Close()
+
+            cmd.CommandText = "SELECT * FROM pannMat WHERE IDfin = @IDfin ORDER BY nr"
+            rd = cmd.ExecuteReader
+            While rd.Read
+                Dim mat As New ClsMateriale
+                mat.cat = rd("cat").ToString
+                mat.descr = rd("descr").ToString
+                mat.Spess = rd("spess")
+                mat.Rho = rd("massaSup") / rd("spess")
+                If mat.cat = "INA" Then
+                    mat.Vent = rd("vent")
+                    mat.EpsEst = rd("epsEst")
+                    mat.EpsInt = rd("epsInt")
+                Else
+                    mat.Lambda = rd("spess") / rd("res")
+                End If
+                mat.bUte = rd("bUte")
+                pann.materiali.Add(mat)
+            End While
+            rd.Close()
+        Catch eGen As Exception
+
+        End Try
+    End Sub
+
+
+    ''' <summary>
     ''' Any error, including a missing finGiunti table, is swallowed and leaves both joints as they
     ''' were.
     ''' </summary>

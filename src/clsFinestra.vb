@@ -119,6 +119,44 @@ Partial Public Class ClsFinestra
         End Set
     End Property
 
+    ''' <summary>
+    ''' Aree e perimetri dalla geometria. Con Lw o Hw a 0 la finestra è data dalla sola area e
+    ''' nulla cambia. BOpa 0: solo vetro; 1: vetro Lg x Hg sopra un pannello Lg x Hg2 in ogni anta;
+    ''' 2: solo pannelli Lg x Hg. Il telaio è il resto della finestra.
+    ''' </summary>
+    Public Sub CalcArea()
+        If mLw = 0 Or mHw = 0 Then Exit Sub
+        Dim areaVetro As Double = 0
+        Dim areaPann As Double = 0
+        Dim perVetro As Double = 0
+        Dim perPann As Double = 0
+        Select Case mBopa
+            Case 0
+                areaVetro = mNrAnte * mLg * mHg
+                perVetro = mNrAnte * 2 * (mLg + mHg)
+            Case 1
+                areaVetro = mNrAnte * mLg * mHg
+                perVetro = mNrAnte * 2 * (mLg + mHg)
+                areaPann = mNrAnte * mLg * mHg2
+                perPann = mNrAnte * 2 * (mLg + mHg2)
+            Case 2
+                areaPann = mNrAnte * mLg * mHg
+                perPann = mNrAnte * 2 * (mLg + mHg)
+        End Select
+        mArea = mLw * mHw
+        mAreaTot = 0
+        For bIndex As Integer = 0 To 8
+            mAreaTot += mArea * mNr(bIndex)
+        Next
+        trasp.Area = areaVetro
+        pann(0) = areaPann
+        telaio.area = mArea - areaVetro - areaPann
+        mFf = telaio.area / mArea
+        giuntoTrasp.lungh = perVetro
+        giuntoPann.lungh = perPann
+        If mTipoDato >= 1 Then CalcU()
+    End Sub
+
     Public Sub CalcGglsh()
         ' TipoCalc 0 uses the plain glass g. TipoCalc 1 uses the tabulated Fshut from ClsScherm.
         ' TipoCalc 2 derives g from Tau, Rho and Alpha. A Besterna outside 0 to 2 leaves mGglSh at
@@ -1009,4 +1047,64 @@ Public Class ClsScherm
             mFshutRif = value
         End Set
     End Property
+End Class
+Public Class clsTelaio
+    Public descr As String
+    Public indMat As Byte
+    Public tipoMat As Byte
+    Public tipoDato As Byte
+    Public spess As Double
+    Public area As Double
+    Public U As Double
+    Public Afe As Double
+    Public Afi As Double
+    Public Afde As Double
+    Public Afdi As Double
+End Class
+Public Class clsVetro
+    Public descr As String
+    Public spess As Double
+    Public lambda As Double
+    ' Vetro non trattato: emissività 0.837 sulle due facce, come in CreaTabVetri.
+    Public epsInt As Double = 0.837
+    Public epsEst As Double = 0.837
+    Public tau As Double
+    Public rho As Double
+End Class
+''' <summary>
+''' Parte trasparente: fino a tre vetri (indici 1 a 3) e le intercapedini fra il vetro nr e nr + 1.
+''' Vetri e intercapedini esistono prima che NrVetri sia impostato.
+''' </summary>
+Public Class ClsTrasp
+    Public descr As String
+    Public NrVetri As Byte
+    Public bCalcU As Byte = 1
+    Public bCalcG As Byte = 1
+    Public G As Double
+    Public U As Double
+    Public EpsEst As Double
+    Public Area As Double
+    Public Incl As Double
+    Private mVetri(3) As clsVetro
+    Private mIntGas(2) As clsIntercGas
+
+    Default Public ReadOnly Property Item(ByVal nr As Integer) As clsVetro
+        Get
+            Return mVetri(nr)
+        End Get
+    End Property
+    Public ReadOnly Property IntGas(ByVal nr As Integer) As clsIntercGas
+        Get
+            Return mIntGas(nr)
+        End Get
+    End Property
+
+    Public Sub New()
+        For nr As Integer = 1 To 3
+            mVetri(nr) = New clsVetro
+        Next
+        For nr As Integer = 1 To 2
+            mIntGas(nr) = New clsIntercGas
+        Next
+    End Sub
 End Class

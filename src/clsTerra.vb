@@ -167,6 +167,62 @@ Partial Public Class ClsTerra
         mHV = 725.0 * mVvent * mP * mEps * mFw 'nb. t in s
         CalcLs()
     End Sub
+    ''' <summary>
+    ''' Dispersione verso il terreno (W/K) con il calcolo di clsControTerra sulle parti di ClsTerra:
+    ''' pavimento(0) è l'area del pavimento, terra.Lambda la conduttività del terreno. Con ambConf 1
+    ''' il pavimento sospeso è in serie con il percorso attraverso il vespaio.
+    ''' </summary>
+    Public Sub CalcLs()
+        Dim lambda As Double = terra.Lambda
+        Dim area As Double = pavimento(0)
+
+        'Spessore totale pavimento espresso in m
+        If pavimento.U = 0.0 Then
+            mDt = pavimento.Spess + lambda / 0.21
+        Else
+            mDt = pavimento.Spess + lambda / pavimento.U
+        End If
+
+        'Larghezza equivalente del pavimento espressa in m
+        If mP = 0.0 Then
+            mB = 0.0
+        Else
+            mB = 2.0 * area / mP
+        End If
+
+        'Conduttanza pavimento controterra
+        If mDt + 0.5 * mZ = 0.0 Then
+            mUbf = 0.0
+        ElseIf mDt + 0.5 * mZ < mB Then
+            mUbf = 2.0 * lambda * Math.Log(Math.PI * mB / (mDt + 0.5 * mZ) + 1.0) / (Math.PI * mB + mDt + 0.5 * mZ)
+        Else
+            mUbf = lambda / (0.457 * mB + mDt + 0.5 * mZ)
+        End If
+
+        'Spessore totale muro espresso in m
+        If muro.U = 0.0 Then
+            mDw = 0.0
+        Else
+            mDw = lambda / muro.U
+        End If
+
+        'Conduttanza muri a contatto con il terreno
+        If mZ = 0.0 Or mDw = 0.0 Then
+            mUbw = 0.0
+        ElseIf mDw >= mDt Then
+            mUbw = 2.0 * lambda * (1.0 + 0.5 * mDt / (mDt + mZ)) * Math.Log(mZ / mDw + 1.0) / (Math.PI * mZ)
+        Else
+            mUbw = 2.0 * lambda * (1.0 + 0.5 * mDw / (mDw + mZ)) * Math.Log(mZ / mDw + 1.0) / (Math.PI * mZ)
+        End If
+
+        If ambConf = 1 Then
+            Dim Ub As Double = pavSosp(0) * pavSosp.U
+            Dim Us As Double = area * mUbf + mZ * mP * mUbw + mH * mP * muro.U + mHV
+            If Ub + Us > 0.0 Then mLs = Ub * Us / (Ub + Us) Else mLs = 0.0
+        Else
+            mLs = area * mUbf + mZ * mP * mUbw
+        End If
+    End Sub
     Public ReadOnly Property Ls As Double
         Get
             Return mLs

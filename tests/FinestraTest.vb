@@ -1,0 +1,114 @@
+''' <summary>
+''' Jobs 10 to 13: windows. Without a climate a window has no database: geometry and U only.
+''' </summary>
+Public Class FinestraTest
+    ''' <summary>
+    ''' One sash 1.2 x 1.5 m with glass 1.0 x 1.3 m.
+    ''' </summary>
+    Private Function Finestra() As ClsFinestra
+        Dim fin As New ClsFinestra(Nothing)
+        fin.Tipo = 1
+        fin.Lw = 1.2
+        fin.Hw = 1.5
+        fin.Lg = 1.0
+        fin.Hg = 1.3
+        Return fin
+    End Function
+
+    <Fact>
+    Public Sub Geometria()
+        Dim fin As ClsFinestra = Finestra()
+        Assert.Equal(1.8, fin.Area, 9)
+        Assert.Equal(1.3, fin.trasp.Area, 9)
+        Assert.Equal(0.5, fin.telaio.area, 9)
+        Assert.Equal(0.5 / 1.8, fin.Ff, 9)
+        Assert.Equal(4.6, fin.giuntoTrasp.lungh, 9)
+        Assert.Equal(0.0, fin.pann.AreaTot)
+        fin(1) = 2
+        fin(3) = 1
+        Assert.Equal(5.4, fin.AreaTot, 9)
+        Assert.Equal(3, fin.NrTot)
+    End Sub
+
+    <Fact>
+    Public Sub GeometriaConPannello()
+        ' Two sashes, each with glass 0.6 x 1.2 over a panel 0.6 x 0.5.
+        Dim fin As New ClsFinestra(Nothing)
+        fin.Tipo = 2
+        fin.Lw = 1.6 : fin.Hw = 2.0 : fin.Lg = 0.6 : fin.Hg = 1.2 : fin.Hg2 = 0.5
+        fin.BOpa = 1
+        Assert.Equal(2, fin.NrAnte)
+        Assert.Equal(1.44, fin.trasp.Area, 9)
+        Assert.Equal(0.6, fin.pann(0), 9)
+        Assert.Equal(3.2 - 1.44 - 0.6, fin.telaio.area, 9)
+        Assert.Equal(7.2, fin.giuntoTrasp.lungh, 9)
+        Assert.Equal(4.4, fin.giuntoPann.lungh, 9)
+        ' Only panels: the whole glass becomes panel.
+        fin.BOpa = 2
+        Assert.Equal(0.0, fin.trasp.Area)
+        Assert.Equal(2 * 0.6 * 1.2, fin.pann(0), 9)
+        Assert.Equal(0.0, fin.giuntoTrasp.lungh)
+        Assert.Equal(7.2, fin.giuntoPann.lungh, 9)
+    End Sub
+
+    <Fact>
+    Public Sub SenzaGeometria()
+        ' A window given by its area: the geometry setters leave it as it is.
+        Dim fin As New ClsFinestra(Nothing)
+        fin.Area = 2
+        fin.Tipo = 1
+        fin.Lg = 1
+        fin.Hg = 1
+        Assert.Equal(2.0, fin.Area)
+        Assert.Equal(1.6, fin.trasp.Area, 9)
+        Assert.Equal(0.4, fin.telaio.area, 9)
+        Assert.Equal(0.2, fin.Ff)
+    End Sub
+
+    Private Function FinestraDoppioVetro() As ClsFinestra
+        Dim fin As ClsFinestra = Finestra()
+        fin.trasp.NrVetri = 2
+        fin.trasp.U = 1.1
+        fin.trasp.IntGas(1).IDgas = 2
+        fin.telaio.U = 1.4
+        fin.telaio.indMat = 1
+        fin.TipoDato = 1
+        Return fin
+    End Function
+
+    <Fact>
+    Public Sub Trasmittanza()
+        Dim fin As ClsFinestra = FinestraDoppioVetro()
+        fin.CalcPsi(1)
+        Assert.Equal(0.04, fin.giuntoTrasp.psi)
+        Dim U As Double = (1.3 * 1.1 + 0.5 * 1.4 + 4.6 * 0.04) / 1.8
+        Assert.Equal(U, fin.U, 9)
+        Assert.Equal("Intercapedine con argon", fin.trasp.IntGas(1).descr)
+        ' Shutter: DeltaR 0.15 in series, weighted by the fixed Fshut 0.6.
+        fin.oscur.tipoTapp = 1
+        fin.oscur.perm = 3
+        fin.CalcUcorr()
+        Dim Ushut As Double = 1 / (1 / U + 0.15)
+        Assert.Equal(Ushut, fin.Ushut, 9)
+        Assert.Equal(0.6 * Ushut + 0.4 * U, fin.Ucorr, 9)
+        ' Detailed psi: a low-E face on pane 1 makes double glazing with one low-E pane.
+        fin.trasp(1).epsInt = 0.1
+        fin.CalcPsi(0)
+        Assert.Equal(0.08, fin.giuntoTrasp.psi)
+        fin.giuntoTrasp.bMiglio = 1
+        fin.CalcPsi(0)
+        Assert.Equal(0.06, fin.giuntoTrasp.psi)
+    End Sub
+
+    <Fact>
+    Public Sub PsiSemplificato()
+        Dim fin As ClsFinestra = FinestraDoppioVetro()
+        fin.telaio.indMat = 7
+        fin.CalcPsi(1)
+        Assert.Equal(0.06, fin.giuntoTrasp.psi)
+        fin.trasp.NrVetri = 1
+        fin.CalcPsi(1)
+        Assert.Equal(0.0, fin.giuntoTrasp.psi)
+        Assert.Equal((1.3 * 1.1 + 0.5 * 1.4) / 1.8, fin.U, 9)
+    End Sub
+End Class
