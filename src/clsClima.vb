@@ -244,7 +244,8 @@ Public Class ClsClima
         comm.Parameters.AddWithValue("@sigla", If(sig, ""))
         Dim rs As OleDb.OleDbDataReader
         rs = comm.ExecuteReader
-        Dim i As Integer
+        ' The hourly arrays are 1-based, as CalcMedie and CalcGG read them.
+        Dim i As Integer = 1
         While rs.Read
             mTempOra(i) = CDbl(rs("temp"))
             mRadDirHora(i) = CDbl(rs("radDir"))
@@ -1766,7 +1767,8 @@ Public Class ClsClima
         ElseIf mRisc(iGiorno) = ZenvozoUtil.GiorniMese(iGiorno) Then
             Brisc = 1
         Else
-            iGiornata = Index - (j - ZenvozoUtil.GiorniMese(iGiorno))
+            ' Day of the month from the hour within the month.
+            iGiornata = (Index - (j - 24 * ZenvozoUtil.GiorniMese(iGiorno)) - 1) \ 24 + 1
             If iGiorno < 6 Then
                 If iGiornata <= mRisc(iGiorno) Then
                     Brisc = 1
