@@ -367,9 +367,9 @@ Partial Public Class ClsFinestra
                 If trasp(1).epsInt <= 0.8 Then nrVetriLowE += 1
                 For TmpIndex As Integer = 2 To trasp.NrVetri
                     If TmpIndex = trasp.NrVetri Then
-                        If trasp(1).epsEst <= 0.8 Then nrVetriLowE += 1
+                        If trasp(TmpIndex).epsEst <= 0.8 Then nrVetriLowE += 1
                     Else
-                        If trasp(1).epsInt <= 0.8 Or trasp(1).epsEst <= 0.8 Then nrVetriLowE += 1
+                        If trasp(TmpIndex).epsInt <= 0.8 Or trasp(TmpIndex).epsEst <= 0.8 Then nrVetriLowE += 1
                     End If
                 Next
                 If (trasp.NrVetri - nrVetriLowE) > 1 Then 'vetro triplo o con un solo low-e

@@ -101,6 +101,58 @@ Public Class FinestraTest
     End Sub
 
     <Fact>
+    Public Sub PsiDettagliatoLowE()
+        Dim fin As ClsFinestra = FinestraDoppioVetro()
+        ' Uncoated double glazing.
+        fin.CalcPsi(0)
+        Assert.Equal(0.06, fin.giuntoTrasp.psi)
+        ' Coated on pane 2 only: one low-E pane, as coated on pane 1.
+        fin.trasp(2).epsEst = 0.1
+        fin.CalcPsi(0)
+        Assert.Equal(0.08, fin.giuntoTrasp.psi)
+        ' Triple glazing with the middle pane coated.
+        fin.trasp.NrVetri = 3
+        fin.trasp(2).epsEst = 0.837
+        fin.trasp(2).epsInt = 0.1
+        fin.telaio.indMat = 6
+        fin.CalcPsi(0)
+        Assert.Equal(0.02, fin.giuntoTrasp.psi)
+        ' With two of three panes coated it counts as double glazing with one low-E pane.
+        fin.trasp(3).epsEst = 0.1
+        fin.CalcPsi(0)
+        Assert.Equal(0.05, fin.giuntoTrasp.psi)
+    End Sub
+
+    <Fact>
+    Public Sub SchermoDaTauRho()
+        Dim fin As New ClsFinestra(Nothing)
+        fin.trasp.G = 0.6
+        fin.trasp.U = 2.0
+        fin.scherm.TipoCalc = 2
+        fin.scherm.Tau = 0.2
+        fin.scherm.Rho = 0.4
+        Assert.Equal(0.4, fin.scherm.Alpha, 9)
+        fin.scherm.Besterna = 1
+        fin.CalcGglsh()
+        Assert.Equal(0.19, fin.GglSh, 9)
+        Assert.Equal(0.19 / 0.6, fin.scherm.Fshut, 9)
+        fin.scherm.Besterna = 0
+        fin.CalcGglsh()
+        Assert.Equal(0.6 * (1 - 0.6 * 0.4 - 0.4 * 1.875 / 30), fin.GglSh, 9)
+        fin.scherm.Besterna = 2
+        fin.CalcGglsh()
+        Assert.Equal(0.12 + 0.6 * (0.4 + 0.4 * 0.4) * 1.2 / 3, fin.GglSh, 9)
+        ' By table: an external light-coloured screen keeps 0.1 of the gains.
+        fin.scherm.TipoCalc = 1
+        fin.scherm.Tipo = 1
+        fin.scherm.Btrasm = 1
+        fin.scherm.Besterna = 1
+        Assert.Equal(0.1, fin.scherm.Fshut)
+        fin.CalcGglsh()
+        Assert.Equal(0.06, fin.GglSh, 9)
+    End Sub
+
+    <Fact>
     Public Sub PsiSemplificato()
         Dim fin As ClsFinestra = FinestraDoppioVetro()
         fin.telaio.indMat = 7
