@@ -198,3 +198,13 @@ INSERT INTO Ug (nrVetri, emiss, spess, U0, U1, U2, G) VALUES
     (3, 1, 2, 1.2, 1.0, 0.8, 0.55), (3, 1, 3, 1.0, 0.9, 0.8, 0.55),
     (3, 4, 0, 1.5, 1.2, 0.8, 0.45), (3, 4, 1, 1.2, 0.9, 0.6, 0.45),
     (3, 4, 2, 0.9, 0.7, 0.6, 0.45), (3, 4, 3, 0.7, 0.6, 0.6, 0.45);
+
+-- Norm catalogue of materials (C in kcal/kgK, as ApriMateriale multiplies it by CalToJ).
+CREATE TABLE materiali (ID INTEGER, nr INTEGER DEFAULT 0, cat TEXT, norma TEXT, descr TEXT,
+    spess DOUBLE, rho DOUBLE, lambda DOUBLE, C DOUBLE, mu DOUBLE);
+INSERT INTO materiali (ID, cat, norma, descr, spess, rho, lambda, C, mu) VALUES
+    (1, 'MUR', 'UNI 10351', 'Mattone pieno', 0.12, 1800, 0.72, 0.2, 10),
+    (2, 'CLS', 'UNI 10351', 'Calcestruzzo ordinario', 0.2, 2200, 1.28, 0.21, 70),
+    (3, 'ISO', 'UNI 10351', 'Polistirene espanso sinterizzato', 0.05, 20, 0.04, 0.3, 60),
+    (4, 'INT', 'UNI 10351', 'Intonaco di calce e gesso', 0.015, 1400, 0.7, 0.24, 10),
+    (5, 'INA', 'UNI 10351', 'Intercapedine d''aria debolmente ventilata', 0.03, 1.2, 0.17, 0.24, 1);
