@@ -1511,6 +1511,7 @@ Public NotInheritable Class ZenvozoIO
                 ct.eps = rd("eps")
                 ct.vVent = rd("vVent")
             End If
+            rd.Close()
         Catch eGen As Exception
 
         End Try

@@ -299,6 +299,11 @@ Public Class ParetiTest
         Assert.Equal({1, 40, 0.5, 0.4, 0.3, 100, 0.5}, {letto.bVesp, letto.P, letto.z, letto.h, letto.spess, letto.area, letto.Upav})
         Assert.Equal({2, 1.8, 1, 0.04, 0.1, 3}, {letto.tipoTerr, letto.lambda, letto.tipoScherm, letto.fw, letto.eps, letto.vVent})
         Assert.Equal(ct.Hv, letto.Hv, 9)
+        ' Reading leaves the user database free for another connection to write.
+        Using altra As New SQLiteConnection("Data Source=" & (ZenvozoIO.percorsoDb & "\zenvozoU.db").Replace("\", "/") & ";Default Timeout=1")
+            altra.Open()
+            Esegui(altra, "DELETE FROM controterra WHERE IDpar = 0")
+        End Using
         ' No row: the floor stays as it was.
         ZenvozoIO.ApriControTerra(letto, ZenvozoIO.connUte, 71)
         Assert.Equal(40.0, letto.P)
