@@ -2846,6 +2846,9 @@ Public NotInheritable Class ZenvozoIO
             .oscur.tipoTapp = rd("tipoTapp")
             .oscur.perm = rd("perm")
             .oscur.DeltaR = rd("deltaR")
+            .scherm.Tipo = rd("tipoTenda")
+            .scherm.Btrasm = rd("trasm")
+            .scherm.Besterna = rd("bEsterna")
             ' If the screen columns are missing, TipoCalc, Tau and Rho keep their previous values.
             Try
                 .scherm.TipoCalc = rd("tipoCalcScherm")
@@ -2854,9 +2857,6 @@ Public NotInheritable Class ZenvozoIO
             Catch eGen As Exception
                 'prior 1.1.9
             End Try
-            .scherm.Tipo = rd("tipoTenda")
-            .scherm.Btrasm = rd("trasm")
-            .scherm.Besterna = rd("bEsterna")
             .scherm.Fshut = rd("rid")
         End With
 

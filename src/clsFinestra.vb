@@ -122,7 +122,7 @@ Partial Public Class ClsFinestra
     ''' <summary>
     ''' Aree e perimetri dalla geometria. Con Lw o Hw a 0 la finestra è data dalla sola area e
     ''' nulla cambia. BOpa 0: solo vetro; 1: vetro Lg x Hg sopra un pannello Lg x Hg2 in ogni anta;
-    ''' 2: solo pannelli Lg x Hg. Il telaio è il resto della finestra.
+    ''' 2: solo pannelli Lg x Hg. Il telaio è il resto della finestra; Ff è la parte non vetrata.
     ''' </summary>
     Public Sub CalcArea()
         If mLw = 0 Or mHw = 0 Then Exit Sub
@@ -151,7 +151,7 @@ Partial Public Class ClsFinestra
         trasp.Area = areaVetro
         pann(0) = areaPann
         telaio.area = mArea - areaVetro - areaPann
-        mFf = telaio.area / mArea
+        mFf = 1 - areaVetro / mArea
         giuntoTrasp.lungh = perVetro
         giuntoPann.lungh = perPann
         If mTipoDato >= 1 Then CalcU()
@@ -910,8 +910,8 @@ Public Class ClsScherm
     End Property
 
     Private Sub CalcFattori()
-        ' Btrasm fixes Tau and Tipo fixes Rho. Values outside the listed cases keep the previous
-        ' ones.
+        ' Btrasm fixes Tau and Tipo fixes Rho, and Alpha follows. Values outside the listed cases
+        ' keep the previous ones.
         Select Case mBtrasm
             Case 1
                 mTau = 0.0
@@ -950,6 +950,7 @@ Public Class ClsScherm
                         mRho = 0.1
                 End Select
         End Select
+        mAlpha = 1 - mTau - mRho
     End Sub
     Private Sub CalcRid()
         ' The reset makes any combination not listed mean no reduction.

@@ -74,6 +74,10 @@ Public Class FinestraDbTest
         Assert.Equal(0.67 * 0.88 * 1.3 * 2, fin.AsolRif(1, 1), 9)
         Assert.Equal(0.1 * 0.67 * 0.84 * 1.3 * 2, fin.AsolEst(1), 9)
         Assert.Equal(0.0, fin.Asol(3, 1))
+        ' A panel under the glass gains nothing.
+        fin.Hg2 = 0.1
+        fin.BOpa = 1
+        Assert.Equal(0.1 * 0.67 * 0.88 * 1.3 * 2, fin.Asol(1, 1), 9)
     End Sub
 
     ''' <summary>
@@ -107,6 +111,8 @@ Public Class FinestraDbTest
         fin.oscur.tipoTapp = 2
         fin.oscur.perm = 2
         fin.CalcUcorr()
+        ' Tau and Rho differ from those of the type's table (0.4 and 0.2).
+        fin.scherm.Tipo = 2 : fin.scherm.Btrasm = 3
         fin.scherm.TipoCalc = 2
         fin.scherm.Tau = 0.2
         fin.scherm.Rho = 0.4
@@ -152,7 +158,7 @@ Public Class FinestraDbTest
             Assert.Equal(If(bOpa < 2, 1, 0), letta.giuntoTrasp.bMiglio)
             Assert.Equal(If(bOpa > 0, fin.giuntoPann.lungh, 0.0), letta.giuntoPann.lungh, 9)
             Assert.Equal(If(bOpa > 0, 0.05, 0.0), letta.giuntoPann.psi)
-            If bOpa < 2 Then Assert.Equal(fin.trasp.Area, letta.trasp.Area, 9)
+            Assert.Equal(fin.trasp.Area, letta.trasp.Area, 9)
             ' The panel and its layers.
             Assert.Equal({"Pannello", "0.03", "12", "1.2"}, {letta.pann.descr, letta.pann.Spess.ToString(Globalization.CultureInfo.InvariantCulture), letta.pann.MassaSup.ToString, letta.pann.U.ToString(Globalization.CultureInfo.InvariantCulture)})
             Assert.Equal(fin.pann.AreaTot, letta.pann(0), 9)
@@ -226,6 +232,7 @@ Public Class FinestraDbTest
         Assert.Equal("Catalogo", fin.descr)
         Assert.Equal({1, 1}, {fin.Tipo, fin.BOpa})
         Assert.Equal(2.64, fin.Area, 9)
+        Assert.Equal(1.3, fin.trasp.Area, 9)
         Assert.Equal(1.6, fin.U)
         Assert.Equal({3, 1}, {fin.telaio.indMat, fin.telaio.tipoDato})
         Assert.Equal({0.07, 0.1, 0.2, 0.3, 0.4, 1.3}, {fin.telaio.spess, fin.telaio.Afe, fin.telaio.Afi, fin.telaio.Afde, fin.telaio.Afdi, fin.telaio.U})

@@ -41,6 +41,8 @@ Public Class FinestraTest
         Assert.Equal(1.44, fin.trasp.Area, 9)
         Assert.Equal(0.6, fin.pann(0), 9)
         Assert.Equal(3.2 - 1.44 - 0.6, fin.telaio.area, 9)
+        ' Ff is the part that is not glass: frame and panel.
+        Assert.Equal(1 - 1.44 / 3.2, fin.Ff, 9)
         Assert.Equal(7.2, fin.giuntoTrasp.lungh, 9)
         Assert.Equal(4.4, fin.giuntoPann.lungh, 9)
         ' Only panels: the whole glass becomes panel.
@@ -150,6 +152,12 @@ Public Class FinestraTest
         Assert.Equal(0.1, fin.scherm.Fshut)
         fin.CalcGglsh()
         Assert.Equal(0.06, fin.GglSh, 9)
+        ' From Tau and Rho by type: Btrasm 1 and Tipo 1 give Tau 0 and Rho 0.5, so Alpha 0.5.
+        fin.scherm.TipoCalc = 2
+        fin.scherm.Btrasm = 1
+        Assert.Equal(0.5, fin.scherm.Alpha, 9)
+        fin.CalcGglsh()
+        Assert.Equal(0.5 * 1.25 / 10, fin.GglSh, 9)
     End Sub
 
     <Fact>
