@@ -757,6 +757,7 @@ Public Class ClsClima
         Set(ByVal Value As Byte)
             mIndGG = Value
             CalcGG()
+            CalcT()
         End Set
     End Property
 
@@ -1277,6 +1278,7 @@ Public Class ClsClima
             mAlt = mAltRif
 
             CalcGG()
+            If IndNorma = 1 Then CalcMedie() Else CalcT()
             mComune = mProv
             Dim i As Integer
             For i = 1 To 12

@@ -19,7 +19,7 @@ Public Class ClimaTest
     End Function
 
     ''' <summary>
-    ''' Hourly year (IndNorma 1): the second read knows the latitude.
+    ''' Hourly year (IndNorma 1) of a province on another's.
     ''' </summary>
     Private Function Orario(ByVal sigla As String, ByVal siglaRif As String) As ClsClima
         Dim cli As New ClsClima(ZenvozoIO.conn)
@@ -52,10 +52,14 @@ Public Class ClimaTest
 
     <Fact>
     Public Sub ProvinciaDatiOrari()
-        Dim cli As ClsClima = Orario("MI", "MI")
+        ' Sigla alone: the province's figures at its own altitude and latitude.
+        Dim cli As New ClsClima(ZenvozoIO.conn)
+        cli.Sigla = "MI"
         ' Every hour of the year counts: a flat year would give December its own mean.
         Assert.Equal(1.7, cli.Te(1), 6)
         Assert.Equal(3.1, cli.Te(12), 6)
+        Assert.Equal(-5.0, cli.Tprog, 9)
+        Assert.Equal(0.5297, cli.FC, 4)
         Assert.Equal(3.9 / 3.6, cli.Irr(1, 0), 6)
         Assert.Equal(650.0, cli.Press(12), 6)
         Assert.Equal(1.5, cli.VventM, 6)
@@ -67,6 +71,39 @@ Public Class ClimaTest
         cli.IndGG = 1
         Assert.Equal(2417.4, cli.GG, 6)
         Assert.Equal("E", cli.Zc)
+    End Sub
+
+    <Fact>
+    Public Sub SoloProvincia()
+        ' Monthly data, Sigla alone: the heating season's mean temperature and FC.
+        Dim cli As New ClsClima(ZenvozoIO.conn)
+        cli.IndNorma = 0
+        cli.Sigla = "PA"
+        Assert.Equal(12.889, cli.TmeRisc, 3)
+        Assert.Equal((20 - cli.TmeRisc) / (20 - 5), cli.FC, 9)
+        ' Hourly year: a second province on the same object, at its own latitude.
+        cli = New ClsClima(ZenvozoIO.conn)
+        cli.Sigla = "MI"
+        cli.Sigla = "PA"
+        Assert.Equal(11.9, cli.Te(1), 6)
+        Assert.Equal(3.84, cli.Irr(1, 1), 3)
+    End Sub
+
+    <Fact>
+    Public Sub ZonaDaGradiGiornoOrari()
+        ' Degree days by extrapolation move Palermo from zone B to C: November heats, and its
+        ' temperature bins and FC follow.
+        Dim cli As New ClsClima(ZenvozoIO.conn)
+        cli.Sigla = "PA"
+        cli.IndGG = 1
+        Assert.Equal("C", cli.Zc)
+        Assert.Equal(16, cli.Risc(11))
+        Dim ore As Double = 0
+        For bin As Integer = 0 To cli.BinMax - cli.BinMin
+            ore += cli.TbinH(11, bin)
+        Next
+        Assert.Equal(24.0 * 16, ore, 6)
+        Assert.Equal(0.445, cli.FC, 3)
     End Sub
 
     <Fact>
