@@ -140,10 +140,10 @@ Public NotInheritable Class ZenvozoIO
         Try
             connUte.Open()
         Catch eGen As Exception
-            ' bDatiServer is set before any file step so that ChiudiConnServer copies back even if
-            ' a later step in this block fails.
+            ' bDatiServer is set as soon as the database has moved to Temp, so that ChiudiConnServer
+            ' copies back even if a later step in this block fails, and never deletes the shared
+            ' file when the move failed and Temp holds no copy.
             Try
-                bDatiServer = True
                 ' A Temp copy left from an earlier session is removed first, because MoveFile
                 ' below does not overwrite an existing target and would throw.
                 If My.Computer.FileSystem.FileExists(My.Computer.FileSystem.SpecialDirectories.Temp & "\zenvozoU.db") Then _
@@ -159,6 +159,7 @@ Public NotInheritable Class ZenvozoIO
                 ' After this move the shared folder holds only the marker, which is exactly the
                 ' state that the check at the top of this routine reports as in use.
                 My.Computer.FileSystem.MoveFile(percorsoDb & "\zenvozoU.db", My.Computer.FileSystem.SpecialDirectories.Temp & "\zenvozoU.db")
+                bDatiServer = True
                 Try
                     connUte.ConnectionString = "Data Source=" & My.Computer.FileSystem.SpecialDirectories.Temp & "\zenvozoU.db;Version=3;"
                     connUte.Open()
@@ -337,10 +338,13 @@ Public NotInheritable Class ZenvozoIO
     'aggiunta campi lambdaD fT e Tprog
     Public Shared Sub AggLamdaDmat(ByRef cnn As SQLiteConnection)
         Dim cmd As New SQLiteCommand(cnn)
+        Dim bNuovoLambdaD As Boolean = False
+        Dim bNuovoW100 As Boolean = False
 
         cmd.CommandText = "ALTER TABLE materiali ADD lambdaD Double DEFAULT 0"
         Try
             cmd.ExecuteNonQuery()
+            bNuovoLambdaD = True
         Catch ex As Exception
 
         End Try
@@ -374,6 +378,7 @@ Public NotInheritable Class ZenvozoIO
         cmd.CommandText = "ALTER TABLE materiali ADD W100 Double DEFAULT 0"
         Try
             cmd.ExecuteNonQuery()
+            bNuovoW100 = True
         Catch ex As Exception
 
         End Try
@@ -402,21 +407,25 @@ Public NotInheritable Class ZenvozoIO
 
         End Try
 
-        ' This sets the new columns to 0 on every row, including rows that already had values. It
-        ' must run only when the columns have just been added.
-        cmd.CommandText = "UPDATE materiali SET lambdaD=0, tipo=0, Tprog=0, fT=0"
-        Try
-            cmd.ExecuteNonQuery()
-        Catch ex As Exception
+        ' These set the new columns to 0 on every row, so each runs only when its columns have
+        ' just been added: values already stored stay.
+        If bNuovoLambdaD Then
+            cmd.CommandText = "UPDATE materiali SET lambdaD=0, tipo=0, Tprog=0, fT=0"
+            Try
+                cmd.ExecuteNonQuery()
+            Catch ex As Exception
 
-        End Try
+            End Try
+        End If
 
-        cmd.CommandText = "UPDATE materiali SET W100=0, URrif=0, Wrif=0, fw=0, URprog=0"
-        Try
-            cmd.ExecuteNonQuery()
-        Catch ex As Exception
+        If bNuovoW100 Then
+            cmd.CommandText = "UPDATE materiali SET W100=0, URrif=0, Wrif=0, fw=0, URprog=0"
+            Try
+                cmd.ExecuteNonQuery()
+            Catch ex As Exception
 
-        End Try
+            End Try
+        End If
 
     End Sub
 
@@ -1011,7 +1020,7 @@ Public NotInheritable Class ZenvozoIO
 
     ''' <summary>
     ''' Reads all layers of a manufacturer material from Access, in nr order when the layout has nr.
-    ''' With no rows mat stays Nothing and the loop below throws on mat.Length.
+    ''' With no rows it returns Nothing.
     ''' </summary>
     Public Shared Function ApriMatAzienda(ByVal ID As Integer, ByRef cnn As OleDbConnection) As ClsMateriale()
         Dim cmd As New OleDbCommand("SELECT * FROM materiali WHERE ID = " & ID & " ORDER BY nr", cnn)
@@ -1065,6 +1074,7 @@ Public NotInheritable Class ZenvozoIO
             ind = ind + 1
         End While
         rd.Close()
+        If mat Is Nothing Then Return mat
 
         For i As Integer = 0 To mat.Length - 1
             If mat(i).Mu = -1 Then
@@ -1364,8 +1374,7 @@ Public NotInheritable Class ZenvozoIO
                              ID & " AND cat='" & mat.cat & "'"
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
-                    ' The migration runs on connUte whatever cnn was passed to this routine.
-                    AggLamdaDmat(connUte)
+                    AggLamdaDmat(cnn)
                     cmd.CommandText = "UPDATE materiali SET lambdaD=" & VirgPunto(.LambdaD.ToString) & ",tipo=" & .Tipo & ",Tprog=" & VirgPunto(.Tprog.ToString) & ",fT=" & VirgPunto(.Ft.ToString) & " WHERE ID=" & _
                            ID & " AND cat='" & mat.cat & "'"
                     cmd.ExecuteNonQuery()
@@ -1376,7 +1385,7 @@ Public NotInheritable Class ZenvozoIO
                               ID & " AND cat='" & mat.cat & "'"
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
-                    AggLamdaDmat(connUte)
+                    AggLamdaDmat(cnn)
                     cmd.CommandText = "UPDATE materiali SET W100=" & VirgPunto(.W100.ToString) & ", URrif=" & VirgPunto(.UrRif.ToString) & ", Wrif=" & VirgPunto(.Wrif.ToString) & ", fw=" & VirgPunto(.Fw.ToString) & ", URprog=" & VirgPunto(.UrProg.ToString) & " WHERE ID=" & _
                       ID & " AND cat='" & mat.cat & "'"
                     cmd.ExecuteNonQuery()

@@ -197,6 +197,15 @@ Public Class ParetiTest
         Dim letto As ClsMateriale = ZenvozoIO.ApriMateriale("MUR", 50, ZenvozoIO.connUte)(0)
         Assert.Equal({0.6, 70}, {letto.convLambda.LambdaD, letto.convLambda.UrProg})
         Esegui(ZenvozoIO.connUte, "DROP TABLE materiali")
+        ' A table of another database that has lambdaD but not W100: the values already stored
+        ' and the one just written stay.
+        Using cnn As New SQLiteConnection("Data Source=:memory:")
+            cnn.Open()
+            Esegui(cnn, "CREATE TABLE materiali (ID, nr, cat, descr, spess, rho, lambda, c, mu, lambdaD, tipo, Tprog, fT)")
+            Esegui(cnn, "INSERT INTO materiali VALUES (51, 0, 'MUR', 'Pietra', 0.4, 2000, 1.7, 0.2, 50, 1.6, 1, 10, 1.05)")
+            ZenvozoIO.SalvaMateriale(cnn, mat, 52)
+            Assert.Equal({"1.6", "1", "0.6", "70"}, Riga(cnn, "SELECT (SELECT lambdaD FROM materiali WHERE ID = 51), (SELECT tipo FROM materiali WHERE ID = 51), lambdaD, URprog FROM materiali WHERE ID = 52"))
+        End Using
     End Sub
 
     ''' <summary>
