@@ -39,6 +39,9 @@ Public Class clsControTerra
         ' setters derive.
         Dim ctr As New clsControTerra
         With ctr
+            .bVesp = mBvesp
+            .UpavSosp = mUpavSosp
+            .Umuro = mUmuro
             .P = mP
             .z = mZ
             .h = mH
@@ -138,8 +141,7 @@ Public Class clsControTerra
     End Property
 
     ''' <summary>
-    ''' Types 0, 1 and 2 set fw; other types keep the current fw. No calcHV runs here, so Hv and
-    ''' Ls keep the old fw until another setter recalculates.
+    ''' Types 0, 1 and 2 set fw; other types keep the current fw. Hv and Ls follow.
     ''' </summary>
     Public Property tipoScherm() As Byte
         Get
@@ -155,6 +157,7 @@ Public Class clsControTerra
                 Case 2
                     mFw = 0.1
             End Select
+            calcHV()
         End Set
     End Property
 
@@ -184,16 +187,13 @@ Public Class clsControTerra
         End Set
     End Property
 
-    ''' <summary>
-    ''' This setter triggers no recalculation; mH reaches Ls only when a later setter runs
-    ''' calcLs.
-    ''' </summary>
     Public Property h() As Double
         Get
             Return mH
         End Get
         Set(ByVal Value As Double)
             mH = Value
+            calcLs()
         End Set
     End Property
 
@@ -265,8 +265,8 @@ Public Class clsControTerra
 
         'Spessore totale pavimento espresso in m
         If mUpav = 0.0 Then
-            ' A zero Upav would divide by zero, so the fixed divisor is used instead.
-            mDt = mSpess + mLambda / 0.21000000000000002
+            ' With no floor transmittance only the surface resistances, 0.21 m²K/W in all, count.
+            mDt = mSpess + mLambda * 0.21000000000000002
         Else
             mDt = mSpess + mLambda / mUpav
         End If

@@ -48,6 +48,15 @@ Partial Public Class ClsTerra
     Public Function Clone() As ClsTerra
         Dim tmpRet As New ClsTerra(clima)
         With tmpRet
+            .descr = descr
+            .ambConf = ambConf
+            .Bg = mBg
+            .larghInt = larghInt
+            .larghEst = larghEst
+            .profond = profond
+            For Each tmpPonte As it.zenvozo.base.clsGiunto In ponti
+                .ponti.Add(tmpPonte.clone)
+            Next
             .pavimento = pavimento.Clone
             .muro = muro.Clone
             .pavSosp = pavSosp.Clone
@@ -58,12 +67,14 @@ Partial Public Class ClsTerra
             ' TipoScherm is set before Fw so the copied Fw replaces the tabulated one.
             .TipoScherm = mTipoScherm
             .Fw = mFw
+            .Vvent = mVvent
             .Eps = mEps
             .mLarghPav = mLarghPav
             .mLunghPav = mLunghPav
             ' terra is replaced after tipoTerr, so the copied lambda wins over the one the
-            ' tipoTerr setter assigned.
+            ' tipoTerr setter assigned, and Ls is computed again with it.
             .terra = terra.Clone
+            .CalcLs()
         End With
         Return tmpRet
     End Function
@@ -101,7 +112,7 @@ Partial Public Class ClsTerra
         End Get
         Set(value As Byte)
             mTipoScherm = value
-            ' Only 0 to 2 set Fw. This setter writes mFw directly, so HV is not recomputed here.
+            ' Only 0 to 2 set Fw; HV and Ls follow.
             Select Case mTipoScherm
                 Case 0
                     mFw = 0.02
@@ -110,6 +121,7 @@ Partial Public Class ClsTerra
                 Case 2
                     mFw = 0.1
             End Select
+            CalcHV()
         End Set
     End Property
     Public ReadOnly Property Hv As Double
@@ -132,6 +144,7 @@ Partial Public Class ClsTerra
         End Get
         Set(value As Double)
             mH = value
+            CalcLs()
         End Set
     End Property
     Public Property Z As Double
@@ -178,7 +191,7 @@ Partial Public Class ClsTerra
 
         'Spessore totale pavimento espresso in m
         If pavimento.U = 0.0 Then
-            mDt = pavimento.Spess + lambda / 0.21
+            mDt = pavimento.Spess + lambda * 0.21
         Else
             mDt = pavimento.Spess + lambda / pavimento.U
         End If

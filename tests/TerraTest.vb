@@ -37,6 +37,9 @@ Public Class TerraTest
         ct.P = 0
         Assert.Equal(0.0, ct.B)
         Assert.Equal(1.5 / 3.3, ct.Ubf, 9)
+        ' Without a floor transmittance the surface resistances, 0.21 m²K/W, make up dt.
+        ct.Upav = 0
+        Assert.Equal(0.3 + 1.5 * 0.21, ct.dt, 9)
     End Sub
 
     <Fact>
@@ -52,6 +55,14 @@ Public Class TerraTest
         Assert.Equal(116.0, ct.Hv, 9)
         Assert.Equal(LsVespaio, ct.Ls, 9)
         Assert.Equal(LsVespaio / 100, ct(3), 9)
+        ' The copy keeps the crawl space and both transmittances.
+        Assert.Equal(LsVespaio, ct.clone.Ls, 9)
+        ' Screen type and height set last still reach Hv and Ls.
+        ct.tipoScherm = 1
+        Assert.Equal(290.0, ct.Hv, 9)
+        ct.h = 0
+        Dim Us As Double = 100 * UbfPiano + 290
+        Assert.Equal(100 * Us / (100 + Us), ct.Ls, 9)
     End Sub
 
     Private Function Terra(ByVal ambConf As Byte) As ClsTerra
@@ -84,10 +95,21 @@ Public Class TerraTest
         Dim copia As ClsTerra = su.Clone
         Assert.Equal(100 * UbfPiano, copia.Ls, 9)
         Assert.Equal(100.0, copia.pavimento.AreaTot)
+        ' La copia ha anche i giunti.
+        copia.CalcHg()
+        Assert.Equal(100 * UbfPiano + 2, copia.Hg, 9)
         ' Terreno di tipo 3: lambda 3.5 e Ls ricalcolato.
         su.TipoTerr = 3
         Assert.Equal(3.5, su.terra.Lambda)
         Assert.NotEqual(100 * UbfPiano, su.Ls)
+        ' Senza U del pavimento dt somma le sole resistenze superficiali, 0.21 m²K/W.
+        su.pavimento.U = 0
+        su.CalcLs()
+        Assert.Equal(0.3 + 3.5 * 0.21, su.Dt, 9)
+        ' Una conduttività del terreno data a mano passa alla copia.
+        su.terra.Lambda = 2.5
+        su.CalcLs()
+        Assert.Equal(su.Ls, su.Clone.Ls, 9)
     End Sub
 
     <Fact>
@@ -103,5 +125,12 @@ Public Class TerraTest
         Assert.Equal(116.0, su.Hv, 9)
         Assert.Equal(LsVespaio, su.Ls, 9)
         Assert.Equal(LsVespaio / 100, su(0), 9)
+        Assert.Equal(LsVespaio, su.Clone.Ls, 9)
+        ' Tipo di schermo e altezza dati per ultimi arrivano a Hv e Ls.
+        su.TipoScherm = 1
+        Assert.Equal(290.0, su.Hv, 9)
+        su.H = 0
+        Dim Us As Double = 100 * UbfPiano + 290
+        Assert.Equal(100 * Us / (100 + Us), su.Ls, 9)
     End Sub
 End Class
