@@ -257,6 +257,8 @@ Partial Public Class ClsFinestra
                 Next
             End While
         End If
+        reader.Close()
+        comm.Dispose()
     End Sub
 
     Public Function AsolEst(indOrient As Integer) As Double
@@ -840,6 +842,7 @@ Public Class ClsScherm
         tmpRet.Tau = mTau
         tmpRet.Rho = mRho
         tmpRet.Fshut = mFshut
+        tmpRet.FshutRif = mFshutRif
         Return tmpRet
     End Function
     Public Property Tipo As Byte

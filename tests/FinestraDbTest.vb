@@ -74,6 +74,10 @@ Public Class FinestraDbTest
         Assert.Equal(0.67 * 0.88 * 1.3 * 2, fin.AsolRif(1, 1), 9)
         Assert.Equal(0.1 * 0.67 * 0.84 * 1.3 * 2, fin.AsolEst(1), 9)
         Assert.Equal(0.0, fin.Asol(3, 1))
+        ' A copied screen keeps its reference factor.
+        fin.scherm.FshutRif = 0.5
+        fin.scherm = fin.scherm.Clone
+        Assert.Equal(0.5 * 0.67 * 0.88 * 1.3 * 2, fin.AsolRif(1, 1), 9)
         ' A panel under the glass gains nothing.
         fin.Hg2 = 0.1
         fin.BOpa = 1
