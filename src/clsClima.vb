@@ -1081,6 +1081,9 @@ Public Class ClsClima
         b = Cos(phi) * Cos(beta) + Sin(phi) * Sin(beta) * Cos(gamma)
         c = Sin(beta) * Sin(gamma)
         For i As Integer = 1 To 12
+            ' No second lit spell until the split case below sets one, whatever the last month had.
+            omegaT2 = 0
+            omegaO2 = 0
             deltaS = mDeltaSol(i) 'rapporti trigonometrici della durata del giorno
             p = Sin(deltaS) * Sin(phi)
             q = Cos(deltaS) * Cos(phi)
@@ -1124,8 +1127,8 @@ Public Class ClsClima
                         omegaT = omegaO2
                     End If
 
-                    ' Cleared here so the second window is added below only when the split case
-                    ' sets it.
+                    ' Cleared again after its use for the roots, so the second window is added below
+                    ' only when the split case sets it.
                     omegaT2 = 0
                     omegaO2 = 0
 

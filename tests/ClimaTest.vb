@@ -67,6 +67,9 @@ Public Class ClimaTest
         ' than the roof.
         Assert.True(cli.Irr(1, 1) > cli.Irr(1, 0))
         Assert.Equal(2404.0, cli.GG)
+        ' A roof facing north at 60° gets the sun at both ends of an April day and all day long
+        ' in May: May's gains hold no second spell of April's.
+        Assert.Equal(3.006246, cli.IrradiazioneGiorno(Math.PI / 3, Math.PI)(5), 6)
         ' Degree days by extrapolation from the hourly temperatures.
         cli.IndGG = 1
         Assert.Equal(2417.4, cli.GG, 6)
