@@ -1,4 +1,4 @@
-Imports system.data.sqlite
+Imports System.Data.SQLite
 Partial Public Class ClsFinestra
     Public descr As String
     Private mTipoDato As Byte
@@ -11,9 +11,9 @@ Partial Public Class ClsFinestra
     Private mIndEps As Byte
     Private mIndSpess As Byte
     Private mIndGas As Byte
-    Private clima As it.zenvozo.base.ClsClima
+    Private clima As ClsClima
     Private conn As SQLiteConnection
-    Public ombre As it.zenvozo.base.ClsOmbre
+    Public ombre As ClsOmbre
 
 
     Private mFw(0 To 8, 0 To 12) As Double
@@ -24,15 +24,15 @@ Partial Public Class ClsFinestra
     Public phiSol(0 To 12) As Double
     Public phiEx(0 To 12) As Double
     Public phiSolRif(0 To 12) As Double
-    Public oscur As New it.zenvozo.base.clsOscur
-    Public scherm As New it.zenvozo.base.ClsScherm
+    Public oscur As New clsOscur
+    Public scherm As New ClsScherm
     Private mGglSh As Double
-    Public telaio As it.zenvozo.base.clsTelaio
-    Public trasp As New it.zenvozo.base.ClsTrasp
-    Public pann As it.zenvozo.base.ClsParete
+    Public telaio As clsTelaio
+    Public trasp As New ClsTrasp
+    Public pann As ClsParete
 
-    Public giuntoTrasp As New it.zenvozo.base.clsGiunto
-    Public giuntoPann As New it.zenvozo.base.clsGiunto
+    Public giuntoTrasp As New clsGiunto
+    Public giuntoPann As New clsGiunto
     Private mTipo As Byte
     Private mBopa As Byte
     Private mNrAnte As Byte
@@ -244,9 +244,9 @@ Partial Public Class ClsFinestra
         ' Columns from index 3 onwards are read by position as orientations 0 to 8, so the column
         ' order of the table matters. The "mese" value is the month index and must stay within 0
         ' to 12. If no rows match, mFw keeps its previous values.
-        Dim comm As New Data.SqLite.SQLiteCommand("SELECT * FROM Fw WHERE vetri=@vetri ORDER BY ID", conn)
+        Dim comm As New SQLiteCommand("SELECT * FROM Fw WHERE vetri=@vetri ORDER BY ID", conn)
         comm.Parameters.AddWithValue("@vetri", trasp.NrVetri)
-        Dim reader As SqLite.SQLiteDataReader
+        Dim reader As SQLiteDataReader
         reader = comm.ExecuteReader
         Dim i As Integer
 

@@ -2,11 +2,11 @@ Imports System.Collections.ObjectModel
 Partial Public Class ClsTerra
     Public descr As String
     Public ambConf As Byte
-    Public clima As it.zenvozo.base.ClsClima
-    Public pavimento As it.zenvozo.base.ClsParete
-    Public muro As it.zenvozo.base.ClsParete
-    Public pavSosp As it.zenvozo.base.ClsParete
-    Public terra As New it.zenvozo.base.ClsMateriale
+    Public clima As ClsClima
+    Public pavimento As ClsParete
+    Public muro As ClsParete
+    Public pavSosp As ClsParete
+    Public terra As New ClsMateriale
     Private mP As Double
     Private mZ As Double
     Private mH As Double
@@ -25,7 +25,7 @@ Partial Public Class ClsTerra
     Private mTipoScherm As Byte
     Private mFw As Double
 
-    Public ponti As New Collection(Of it.zenvozo.base.clsGiunto)
+    Public ponti As New Collection(Of clsGiunto)
     Private mHg As Double
     Private mHgRif As Double
     Private mHgClass As Double
@@ -54,7 +54,7 @@ Partial Public Class ClsTerra
             .larghInt = larghInt
             .larghEst = larghEst
             .profond = profond
-            For Each tmpPonte As it.zenvozo.base.clsGiunto In ponti
+            For Each tmpPonte As clsGiunto In ponti
                 .ponti.Add(tmpPonte.clone)
             Next
             .pavimento = pavimento.Clone
@@ -290,7 +290,7 @@ Partial Public Class ClsTerra
         ' Hg starts from Ls, so CalcLs must have run first. Each joint adds lungh × psi. Example:
         ' 10 m × 0.1 + 5 m × 0.2 adds 2. With an empty collection, Hg equals Ls.
         mHg = mLs
-        For Each tmpPonte As Global.it.zenvozo.base.clsGiunto In ponti
+        For Each tmpPonte As clsGiunto In ponti
             mHg += tmpPonte.lungh * tmpPonte.psi
         Next
     End Sub
@@ -342,7 +342,7 @@ Partial Public Class ClsTerra
             End If
         End Get
     End Property
-    Public Sub New(ByRef cli As it.zenvozo.BASE.ClsClima)
+    Public Sub New(ByRef cli As ClsClima)
 
         clima = cli
         pavimento = New ClsParete(clima)
