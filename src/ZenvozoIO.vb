@@ -2130,11 +2130,9 @@ Public NotInheritable Class ZenvozoIO
     ''' </summary>
     Public Shared Sub SalvaFinestra(ByRef cnn As SQLiteConnection, ByRef fi As ClsFinestra, ByVal IDfin As Integer)
         Dim cmd As New SQLiteCommand(cnn)
-        Dim fin As ClsFinestra
 
         'tabella finestre
-        fin = fi 'assegnata per semplificare nomenclatura
-        With fin
+        With fi
             cmd.CommandText = "INSERT INTO finestre (IDfin,descr,area,Ff,U,eps,g) VALUES (" _
                & IDfin & ",'" _
                & Apo2(.descr) & "'," _
@@ -2349,9 +2347,6 @@ Public NotInheritable Class ZenvozoIO
                  & VirgPunto(gi.psi.ToString) & "," _
                  & VirgPunto(gi.lungh.ToString) & "," _
                  & gi.bMiglio & ")")
-            ' gi only shortens the reference. Setting it to Nothing does not affect
-            ' fi.giuntoTrasp.
-            gi = Nothing
             cmd.ExecuteNonQuery()
         End If
         'giunto pannello
@@ -2362,8 +2357,6 @@ Public NotInheritable Class ZenvozoIO
              & 2 & "," _
              & VirgPunto(gi.psi.ToString) & "," _
              & VirgPunto(gi.lungh.ToString) & ")")
-            ' gi only shortens the reference. Setting it to Nothing does not affect fi.giuntoPann.
-            gi = Nothing
             cmd.ExecuteNonQuery()
         End If
     End Sub
@@ -2534,7 +2527,6 @@ Public NotInheritable Class ZenvozoIO
                     & ig.IDgas & "," _
                     & VirgPunto(ig.spess.ToString) & "," _
                     & VirgPunto(ig.R.ToString) & ")"
-                ig = Nothing
                 cmd.ExecuteNonQuery()
             Next
         End With

@@ -108,7 +108,7 @@ Public NotInheritable Class ZenvozoUtil
             car = vbNullChar
             Beep()
         End If
-        Return CType(car, Char)
+        Return car
     End Function
 
     Public Shared Function Reali(ByVal car As Char) As Char
@@ -122,7 +122,7 @@ Public NotInheritable Class ZenvozoUtil
         If Char.IsPunctuation(car) Then
             If car <> "-" Then car = "."
         End If
-        Return CType(car, Char)
+        Return car
     End Function
 
     Public Shared Function Apo2(ByVal str As String) As String

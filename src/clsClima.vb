@@ -157,7 +157,7 @@ Public Class ClsClima
     ''' </summary>
     Private Sub CalcIrrOra()
         ' chiamare dopo CalcPh
-        Dim i, Lat1, Lat2, j As Integer
+        Dim Lat1, Lat2, j As Integer
         Dim InD(8), OutD(8) As Double
         Dim comm As SQLite.SQLiteCommand
         Dim rs As SQLite.SQLiteDataReader
@@ -933,8 +933,7 @@ Public Class ClsClima
     Private Sub SelSiglaRif()
         If mSigla = "" Then Exit Sub
         Dim comm As SQLite.SQLiteCommand
-        Dim ss As String = "SELECT * FROM prov WHERE sigla = @sigla"
-        comm = New SQLite.SQLiteCommand(ss, conn)
+        comm = New SQLite.SQLiteCommand("SELECT * FROM prov WHERE sigla = @sigla", conn)
         comm.Parameters.AddWithValue("@sigla", If(mSiglaRif, ""))
         Dim rs As SQLite.SQLiteDataReader
         rs = comm.ExecuteReader
@@ -2145,7 +2144,6 @@ Public Class ClsClima
         If indMese = 0 Then Return 0
 
         Dim Te1 As Double = mTe(indMese)
-        Dim dekta As Double = 0
 
         If indGiorno <= 15 Then
             If indMese = 1 Then
