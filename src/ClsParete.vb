@@ -69,9 +69,6 @@ Public Class ClsParete
             .acu = acu.Clone
             .condSup = New ClsCondSup
             .condSup.controTerra = condSup.controTerra.clone
-            .condSup.controTerra.bVesp = condSup.controTerra.bVesp
-            .condSup.controTerra.UpavSosp = condSup.controTerra.UpavSosp
-            .condSup.controTerra.Umuro = condSup.controTerra.Umuro
         End With
         Return tmpRet
     End Function
