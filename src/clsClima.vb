@@ -1835,10 +1835,10 @@ Public Class ClsClima
             mGG = mGGrif + 1.82 * (mAlt - mAltCom)
         Else
             Dim j, m, p, g As Integer
-            ' Extrapolation path sums degree-hours below 20 °C from 1 January to 14 April and 15
-            ' October to 31 December. Each hour is corrected for altitude against mAltRif. Skipped
-            ' days still advance hh, so it stays aligned with the calendar, and the total is
-            ' divided by 24 at the end.
+            ' Extrapolation path sums degree-hours below mTint (20 °C) from 1 January to 14 April
+            ' and 15 October to 31 December. Each hour is corrected for altitude against mAltRif.
+            ' Skipped days still advance hh, so it stays aligned with the calendar, and the total
+            ' is divided by 24 at the end.
             For i = 1 To 12
                 If i < 5 Or i > 9 Then
                     Select Case i
@@ -1862,7 +1862,7 @@ Public Class ClsClima
                     For p = j To m
                         For g = 1 To 24
                             hh = hh + 1
-                            If mTempOra(hh) - (mAlt - mAltRif) * mDelta < 20 Then Key2 += 20 - (mTempOra(hh) - (mAlt - mAltRif) * mDelta)
+                            If mTempOra(hh) - (mAlt - mAltRif) * mDelta < mTint Then Key2 += mTint - (mTempOra(hh) - (mAlt - mAltRif) * mDelta)
                         Next
                     Next
 
@@ -2102,11 +2102,11 @@ Public Class ClsClima
 
 
     ''' <summary>
-    ''' For example TmeRisc 6 and Tprog −5 give 14/25 = 0.56. A Tprog of 20 divides by zero.
+    ''' For example TmeRisc 6 and Tprog −5 give 14/25 = 0.56. A Tprog equal to Tint divides by zero.
     ''' </summary>
     Public Sub CalcFC()
         'Calcolo Fattore Correttio per la temperatura di progetto
-        mFC = (20 - mTmeRisc) / (20 - mTprog)
+        mFC = (mTint - mTmeRisc) / (mTint - mTprog)
 
     End Sub
     Public ReadOnly Property FC() As Double
@@ -2275,19 +2275,19 @@ Public Class ClsClima
         F(24) = 0.82
 
 
-        'DELTA SOL
-        mDeltaSol(1) = -0.3647738136668149
-        mDeltaSol(2) = -0.22008601867648495
-        mDeltaSol(3) = -0.03560471674068432
-        mDeltaSol(4) = 0.16545721308906244
-        mDeltaSol(5) = 0.32585297134734137
-        mDeltaSol(6) = 0.40212385965949354
-        mDeltaSol(7) = 0.3726277953007894
-        mDeltaSol(8) = 0.2441715623540067
-        mDeltaSol(9) = 0.0582939970166106
-        mDeltaSol(10) = -0.1434660645139339
-        mDeltaSol(11) = -0.31485739705977706
-        mDeltaSol(12) = -0.3986332011555049
+        'DELTA SOL: declinazione solare del giorno medio di ogni mese, in gradi
+        mDeltaSol(1) = -20.9 * Math.PI / 180
+        mDeltaSol(2) = -12.61 * Math.PI / 180
+        mDeltaSol(3) = -2.04 * Math.PI / 180
+        mDeltaSol(4) = 9.48 * Math.PI / 180
+        mDeltaSol(5) = 18.67 * Math.PI / 180
+        mDeltaSol(6) = 23.04 * Math.PI / 180
+        mDeltaSol(7) = 21.35 * Math.PI / 180
+        mDeltaSol(8) = 13.99 * Math.PI / 180
+        mDeltaSol(9) = 3.34 * Math.PI / 180
+        mDeltaSol(10) = -8.22 * Math.PI / 180
+        mDeltaSol(11) = -18.04 * Math.PI / 180
+        mDeltaSol(12) = -22.84 * Math.PI / 180
 
     End Sub
 

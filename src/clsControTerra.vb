@@ -265,8 +265,8 @@ Public Class clsControTerra
 
         'Spessore totale pavimento espresso in m
         If mUpav = 0.0 Then
-            ' With no floor transmittance only the surface resistances, 0.21 m²K/W in all, count.
-            mDt = mSpess + mLambda * 0.21000000000000002
+            ' With no floor transmittance only the surface resistances count, inner and outer.
+            mDt = mSpess + mLambda * (0.17 + 0.04)
         Else
             mDt = mSpess + mLambda / mUpav
         End If
