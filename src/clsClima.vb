@@ -158,7 +158,7 @@ Public Class ClsClima
     Private Sub CalcIrrOra()
         ' chiamare dopo CalcPh
         Dim Lat1, Lat2, j As Integer
-        Dim InD(8), OutD(8) As Double
+        Dim irrLat1(8), irrLat2(8) As Double
         Dim comm As SQLite.SQLiteCommand
         Dim rs As SQLite.SQLiteDataReader
 
@@ -190,13 +190,13 @@ Public Class ClsClima
         While rs.Read
             ' Columns from index 2 hold orientations 0 to 8.
             For j = 0 To 8
-                InD(j) = CDbl(rs(j + 2))
+                irrLat1(j) = CDbl(rs(j + 2))
             Next
             ' Second row of the pair, at Lat2.
             rs.Read()
             For j = 0 To 8
-                OutD(j) = CDbl(rs(j + 2))
-                mIrrOra(CInt(rs("ora")), j) = ZenvozoUtil.Interp(mLat, Lat1, Lat2, InD(j), OutD(j))
+                irrLat2(j) = CDbl(rs(j + 2))
+                mIrrOra(CInt(rs("ora")), j) = ZenvozoUtil.Interp(mLat, Lat1, Lat2, irrLat1(j), irrLat2(j))
                 ' Negative interpolated values are clamped to 0.
                 If mIrrOra(CInt(rs("ora")), j) < 0 Then mIrrOra(CInt(rs("ora")), j) = 0
             Next
@@ -516,8 +516,8 @@ Public Class ClsClima
         ' fhor , fov e ffin per tre valori dell'angolo orizzontale e 4 (5)per quello verticale (dal piano) 
 
         Dim Lat1, Lat2 As Integer
-        Dim fhor(12, 8, 4) As Double 'mese,latitudine,Iinterpola,orientament alpha, beta
-        Dim fhor2(12, 8, 4) As Double
+        Dim fLat1(12, 8, 4) As Double 'mese,latitudine,Iinterpola,orientament alpha, beta
+        Dim fLat2(12, 8, 4) As Double
         Dim comm As New SQLite.SQLiteCommand
         Dim rs As SQLite.SQLiteDataReader
         Dim i, j, k As Integer
@@ -547,7 +547,7 @@ Public Class ClsClima
         rs = comm.ExecuteReader()
         While rs.Read()
             For i = 1 To 8
-                fhor(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
+                fLat1(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
             Next
         End While
         rs.Close()
@@ -556,7 +556,7 @@ Public Class ClsClima
         rs = comm.ExecuteReader()
         While rs.Read()
             For i = 1 To 8
-                fhor2(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
+                fLat2(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
             Next
         End While
         rs.Close()
@@ -565,7 +565,7 @@ Public Class ClsClima
             For j = 1 To 8
                 For k = 0 To 4
 
-                    mFhor(i, j, k) = ZenvozoUtil.Interp(mLat, Lat1, Lat2, fhor(i, j, k), fhor2(i, j, k))
+                    mFhor(i, j, k) = ZenvozoUtil.Interp(mLat, Lat1, Lat2, fLat1(i, j, k), fLat2(i, j, k))
                 Next
             Next
         Next
@@ -574,7 +574,7 @@ Public Class ClsClima
         rs = comm.ExecuteReader()
         While rs.Read()
             For i = 1 To 8
-                fhor(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
+                fLat1(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
             Next
         End While
         rs.Close()
@@ -583,7 +583,7 @@ Public Class ClsClima
         rs = comm.ExecuteReader()
         While rs.Read()
             For i = 1 To 8
-                fhor2(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
+                fLat2(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
             Next
         End While
         rs.Close()
@@ -592,7 +592,7 @@ Public Class ClsClima
         For i = 1 To 12
             For j = 1 To 8
                 For k = 0 To 3
-                    mFov(i, j, k) = ZenvozoUtil.Interp(mLat, Lat1, Lat2, fhor(i, j, k), fhor2(i, j, k))
+                    mFov(i, j, k) = ZenvozoUtil.Interp(mLat, Lat1, Lat2, fLat1(i, j, k), fLat2(i, j, k))
                 Next
             Next
         Next
@@ -602,7 +602,7 @@ Public Class ClsClima
         rs = comm.ExecuteReader()
         While rs.Read()
             For i = 1 To 8
-                fhor(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
+                fLat1(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
             Next
         End While
         rs.Close()
@@ -611,7 +611,7 @@ Public Class ClsClima
         rs = comm.ExecuteReader()
         While rs.Read()
             For i = 1 To 8
-                fhor2(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
+                fLat2(CInt(rs("Mese")), i, CInt(rs("angolo"))) = CDbl(rs(i + 3))
             Next
         End While
         rs.Close()
@@ -619,7 +619,7 @@ Public Class ClsClima
         For i = 1 To 12
             For j = 1 To 8
                 For k = 0 To 3
-                    mFfin(i, j, k) = ZenvozoUtil.Interp(mLat, Lat1, Lat2, fhor(i, j, k), fhor2(i, j, k))
+                    mFfin(i, j, k) = ZenvozoUtil.Interp(mLat, Lat1, Lat2, fLat1(i, j, k), fLat2(i, j, k))
                 Next
             Next
         Next
@@ -1207,12 +1207,12 @@ Public Class ClsClima
         'if omegas (feb)=0 then^?OMEGAS (GEN)=OMEGAS(feb)=omegasMarch complessivamente meglio trovarli tutti all'inizio
         'poi anche quando scelgo da comb mesi mi specifica solo i mesi e non le coppie mesi
 
-        Dim dReclinazione As Double
-        Dim dAngoloUsml As Double
-        Dim dDecimali As Double
+        Dim dAngoloGiorno As Double
+        Dim dOraSolare As Double
+        Dim dEqTempo As Double
         Dim dAngoloOrario As Double
-        Dim dAngoloAzimutale As Double
-        Dim dIrragg As Double
+        Dim dDeclinazione As Double
+        Dim dAltezzaSolare As Double
         Dim a As Double = 0.000075
         Dim b As Double = 0.001868
         Dim c As Double = 0.032077
@@ -1229,27 +1229,27 @@ Public Class ClsClima
         Dim cb As Double = (1 + Cos(beta)) / 2 'verificarlo fremtro part isotropa
         Dim sb As Double = (1 - Cos(beta)) / 2  'verificarlo 
         ' Day angle in radians, 0 on day 1.
-        dReclinazione = 2 * Math.PI * (giorno - 1) / 365
-        ' This radian series is converted to hours by 24/2π and added to the clock hour as a time
-        ' correction.
-        dDecimali = (a + (b * Cos(dReclinazione)) - (c * Sin(dReclinazione)) - (d * Cos(2 * dReclinazione)) - (e * Sin(2 * dReclinazione))) * 24 / (2 * Math.PI)
-        dAngoloAzimutale = f + (g * Cos(dReclinazione)) + (h * Sin(dReclinazione)) + (i * Cos(2 * dReclinazione)) + (j * Sin(2 * dReclinazione)) + (k * Cos(3 * dReclinazione)) + (l * Sin(3 * dReclinazione))
+        dAngoloGiorno = 2 * Math.PI * (giorno - 1) / 365
+        ' Equation of time: this radian series is converted to hours by 24/2π and added to the
+        ' clock hour.
+        dEqTempo = (a + (b * Cos(dAngoloGiorno)) - (c * Sin(dAngoloGiorno)) - (d * Cos(2 * dAngoloGiorno)) - (e * Sin(2 * dAngoloGiorno))) * 24 / (2 * Math.PI)
+        dDeclinazione = f + (g * Cos(dAngoloGiorno)) + (h * Sin(dAngoloGiorno)) + (i * Cos(2 * dAngoloGiorno)) + (j * Sin(2 * dAngoloGiorno)) + (k * Cos(3 * dAngoloGiorno)) + (l * Sin(3 * dAngoloGiorno))
         ' Longitude offset from 15° at 15° per hour. For example mLong 12.5 shifts the hour by −10
         ' minutes.
-        dAngoloUsml = ora + dDecimali + ((mLong - 15) / 15)
+        dOraSolare = ora + dEqTempo + ((mLong - 15) / 15)
         ' Hour angle, 15° per hour from noon, negative before noon.
-        dAngoloOrario = 15 * (dAngoloUsml - 12) * Math.PI / 180
-        ' Solar elevation, with dAngoloAzimutale entering as the angle δ of the elevation formula.
-        dIrragg = Math.Asin((Cos(phi) * Cos(dAngoloAzimutale) * Cos(dAngoloOrario)) + (Sin(phi) * Sin(dAngoloAzimutale)))
-        If dIrragg > 0 Then
+        dAngoloOrario = 15 * (dOraSolare - 12) * Math.PI / 180
+        ' Solar elevation.
+        dAltezzaSolare = Math.Asin((Cos(phi) * Cos(dDeclinazione) * Cos(dAngoloOrario)) + (Sin(phi) * Sin(dDeclinazione)))
+        If dAltezzaSolare > 0 Then
             Dim dAngoloAzimut As Double
-            dAngoloAzimut = Math.Asin(Cos(dAngoloAzimutale) * Sin(dAngoloOrario) / Cos(dIrragg))
+            dAngoloAzimut = Math.Asin(Cos(dDeclinazione) * Sin(dAngoloOrario) / Cos(dAltezzaSolare))
             ' Asin alone gives the azimuth within ±π/2, and its sign is made to follow the hour
             ' angle.
             If dAngoloOrario * dAngoloAzimut < 0 Then dAngoloAzimut = -dAngoloAzimut
-            Dim cost As Double = Sin(dIrragg) * Cos(beta) + Cos(dIrragg) * Cos(dAngoloAzimut - gamma) * Sin(beta)
+            Dim cost As Double = Sin(dAltezzaSolare) * Cos(beta) + Cos(dAltezzaSolare) * Cos(dAngoloAzimut - gamma) * Sin(beta)
             Dim rb As Double
-            rb = cost / Sin(dIrragg)
+            rb = cost / Sin(dAltezzaSolare)
             ' Sun behind the plane gives 0. The ratio to the horizontal beam is capped at 1.
             If rb < 0 Then rb = 0
             If rb > 1 Then rb = 1
@@ -1655,8 +1655,8 @@ Public Class ClsClima
         Get
             Return mLatMin
         End Get
-        Set(ByVal IntVar As Integer)
-            mLatMin = IntVar
+        Set(ByVal Value As Integer)
+            mLatMin = Value
             CalcLat()
         End Set
     End Property
@@ -1826,7 +1826,7 @@ Public Class ClsClima
         'calcola i gradi x giorni e la zona climatica
         'attenzione: enveri 231/01 ID=69 ZC=E  ER 33/05 ID=60 ZC=F
         Dim i, hh As Integer
-        Dim Key2 As Double
+        Dim gradiOra As Double
         Dim DD(1, 1), VV(1, 1) As Double
 
         If mIndGG = 0 Then
@@ -1862,7 +1862,7 @@ Public Class ClsClima
                     For p = j To m
                         For g = 1 To 24
                             hh = hh + 1
-                            If mTempOra(hh) - (mAlt - mAltRif) * mDelta < mTint Then Key2 += mTint - (mTempOra(hh) - (mAlt - mAltRif) * mDelta)
+                            If mTempOra(hh) - (mAlt - mAltRif) * mDelta < mTint Then gradiOra += mTint - (mTempOra(hh) - (mAlt - mAltRif) * mDelta)
                         Next
                     Next
 
@@ -1883,7 +1883,7 @@ Public Class ClsClima
                     Next
                 End If
             Next
-            mGG = Key2 / 24
+            mGG = gradiOra / 24
         End If
 
 
