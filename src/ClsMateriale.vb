@@ -39,11 +39,11 @@ Public Class ClsMateriale
     End Property
 
     Public Function Clone() As ClsMateriale
-        Dim tmpRet As ClsMateriale = CType(MemberwiseClone(), ClsMateriale)
-        tmpRet.convLambda = convLambda.Clone
-        If ur IsNot Nothing Then tmpRet.ur = CType(ur.Clone, Double())
-        If sd IsNot Nothing Then tmpRet.sd = CType(sd.Clone, Double())
-        Return tmpRet
+        Dim copia As ClsMateriale = CType(MemberwiseClone(), ClsMateriale)
+        copia.convLambda = convLambda.Clone
+        If ur IsNot Nothing Then copia.ur = CType(ur.Clone, Double())
+        If sd IsNot Nothing Then copia.sd = CType(sd.Clone, Double())
+        Return copia
     End Function
 End Class
 

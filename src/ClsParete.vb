@@ -50,17 +50,17 @@ Public Class ClsParete
 
     Public ReadOnly Property AreaTot As Double
         Get
-            Dim tmpRet As Double = 0.0
-            For bIndex As Integer = 0 To 8
-                tmpRet += mArea(bIndex)
+            Dim somma As Double = 0.0
+            For indOrient As Integer = 0 To 8
+                somma += mArea(indOrient)
             Next
-            Return tmpRet
+            Return somma
         End Get
     End Property
 
     Public Function Clone() As ClsParete
-        Dim tmpRet As ClsParete = CType(MemberwiseClone(), ClsParete)
-        With tmpRet
+        Dim copia As ClsParete = CType(MemberwiseClone(), ClsParete)
+        With copia
             .mArea = CType(mArea.Clone, Double())
             .materiali = New Collection(Of ClsMateriale)
             For Each mat As ClsMateriale In materiali
@@ -70,7 +70,7 @@ Public Class ClsParete
             .condSup = New ClsCondSup
             .condSup.controTerra = condSup.controTerra.clone
         End With
-        Return tmpRet
+        Return copia
     End Function
 
     Public Sub New(ByRef cli As ClsClima)
@@ -102,9 +102,9 @@ Public Class ClsAcustica
     End Property
 
     Public Function Clone() As ClsAcustica
-        Dim tmpRet As ClsAcustica = CType(MemberwiseClone(), ClsAcustica)
-        tmpRet.mDatoAdd = CType(mDatoAdd.Clone, Double())
-        Return tmpRet
+        Dim copia As ClsAcustica = CType(MemberwiseClone(), ClsAcustica)
+        copia.mDatoAdd = CType(mDatoAdd.Clone, Double())
+        Return copia
     End Function
 End Class
 

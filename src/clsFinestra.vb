@@ -145,8 +145,8 @@ Partial Public Class ClsFinestra
         End Select
         mArea = mLw * mHw
         mAreaTot = 0
-        For bIndex As Integer = 0 To 8
-            mAreaTot += mArea * mNr(bIndex)
+        For indOrient As Integer = 0 To 8
+            mAreaTot += mArea * mNr(indOrient)
         Next
         trasp.Area = areaVetro
         pann(0) = areaPann
@@ -294,9 +294,9 @@ Partial Public Class ClsFinestra
             mNr(Index) = value
             mAreaTot = 0.0
             mNrTot = 0
-            For bIndex As Integer = 0 To 8
-                mAreaTot += mArea * mNr(bIndex)
-                mNrTot += mNr(bIndex)
+            For indOrient As Integer = 0 To 8
+                mAreaTot += mArea * mNr(indOrient)
+                mNrTot += mNr(indOrient)
             Next
         End Set
     End Property
@@ -309,10 +309,10 @@ Partial Public Class ClsFinestra
             ' The area is split into frame Ff·A and glass (1−Ff)·A. Example: A 2 and Ff 0.2 give
             ' frame 0.4 and glass 1.6. U is recomputed only when TipoDato is 1 or more.
             mArea = value
-            Dim bIndex As Integer
+            Dim indOrient As Integer
             mAreaTot = 0
-            For bIndex = 0 To 8
-                mAreaTot += mArea * mNr(bIndex)
+            For indOrient = 0 To 8
+                mAreaTot += mArea * mNr(indOrient)
             Next
             telaio.area = mFf * mArea
             trasp.Area = (1 - Ff) * Area
@@ -367,11 +367,11 @@ Partial Public Class ClsFinestra
                 Dim nrVetriLowE As Integer = 0
                 ' A surface with emissivity of 0.8 or less counts as low-E.
                 If trasp(1).epsInt <= 0.8 Then nrVetriLowE += 1
-                For TmpIndex As Integer = 2 To trasp.NrVetri
-                    If TmpIndex = trasp.NrVetri Then
-                        If trasp(TmpIndex).epsEst <= 0.8 Then nrVetriLowE += 1
+                For indVetro As Integer = 2 To trasp.NrVetri
+                    If indVetro = trasp.NrVetri Then
+                        If trasp(indVetro).epsEst <= 0.8 Then nrVetriLowE += 1
                     Else
-                        If trasp(TmpIndex).epsInt <= 0.8 Or trasp(TmpIndex).epsEst <= 0.8 Then nrVetriLowE += 1
+                        If trasp(indVetro).epsInt <= 0.8 Or trasp(indVetro).epsEst <= 0.8 Then nrVetriLowE += 1
                     End If
                 Next
                 If (trasp.NrVetri - nrVetriLowE) > 1 Then 'vetro triplo o con un solo low-e
@@ -566,9 +566,9 @@ Partial Public Class ClsFinestra
             telaio = New clsTelaio
         End If
         ' Months 1 to 12 default to 1.0 until CalcFw loads the table. Month 0 stays 0.
-        For bIndex As Integer = 1 To 12
-            For nrIndex As Integer = 0 To 8
-                mFw(nrIndex, bIndex) = 1.0
+        For indMese As Integer = 1 To 12
+            For indOrient As Integer = 0 To 8
+                mFw(indOrient, indMese) = 1.0
             Next
         Next
 
@@ -594,12 +594,12 @@ Public Class clsGiunto
     Public bMiglio As Byte
 
     Public Function clone() As clsGiunto
-        Dim tmpRet As New clsGiunto
-        tmpRet.descr = descr
-        tmpRet.lungh = lungh
-        tmpRet.bMiglio = bMiglio
-        tmpRet.psi = psi
-        Return tmpRet
+        Dim copia As New clsGiunto
+        copia.descr = descr
+        copia.lungh = lungh
+        copia.bMiglio = bMiglio
+        copia.psi = psi
+        Return copia
     End Function
 End Class
 Public Class clsIntercGas
@@ -614,14 +614,14 @@ Public Class clsIntercGas
     Private enGas(4) As String
 
     Public Function clone() As clsIntercGas
-        Dim tmpRet As New clsIntercGas
-        With tmpRet
+        Dim copia As New clsIntercGas
+        With copia
             ' Going through the IDgas setter refreshes the gas constants and descr in the copy.
             .IDgas = mIDgas
             .spess = mSpess
             .R = mR
         End With
-        Return tmpRet
+        Return copia
     End Function
     Public ReadOnly Property lambda As Double
         Get
@@ -710,12 +710,12 @@ Public Class clsOscur
     Private mTipoTapp As Byte
     Private mPerm As Byte
     Public Function clone() As clsOscur
-        Dim tmpRet As New clsOscur
-        tmpRet.tipoTapp = mTipoTapp
-        tmpRet.perm = mPerm
+        Dim copia As New clsOscur
+        copia.tipoTapp = mTipoTapp
+        copia.perm = mPerm
         ' DeltaR is copied last so an explicitly set value overrides the table.
-        tmpRet.DeltaR = mDeltaR
-        Return tmpRet
+        copia.DeltaR = mDeltaR
+        Return copia
 
     End Function
 
@@ -832,18 +832,18 @@ Public Class ClsScherm
 
 
     Public Function Clone() As ClsScherm
-        Dim tmpRet As New ClsScherm
-        tmpRet.TipoCalc = mTipoCalc
-        tmpRet.Tipo = mTipo
-        tmpRet.Btrasm = mBtrasm
-        tmpRet.Besterna = mBesterna
+        Dim copia As New ClsScherm
+        copia.TipoCalc = mTipoCalc
+        copia.Tipo = mTipo
+        copia.Btrasm = mBtrasm
+        copia.Besterna = mBesterna
         ' Tau, Rho and Fshut are set after Tipo and Btrasm so the copied values override what the
         ' tables produced.
-        tmpRet.Tau = mTau
-        tmpRet.Rho = mRho
-        tmpRet.Fshut = mFshut
-        tmpRet.FshutRif = mFshutRif
-        Return tmpRet
+        copia.Tau = mTau
+        copia.Rho = mRho
+        copia.Fshut = mFshut
+        copia.FshutRif = mFshutRif
+        Return copia
     End Function
     Public Property Tipo As Byte
         Get

@@ -46,16 +46,16 @@ Partial Public Class ClsTerra
     End Property
 
     Public Function Clone() As ClsTerra
-        Dim tmpRet As New ClsTerra(clima)
-        With tmpRet
+        Dim copia As New ClsTerra(clima)
+        With copia
             .descr = descr
             .ambConf = ambConf
             .Bg = mBg
             .larghInt = larghInt
             .larghEst = larghEst
             .profond = profond
-            For Each tmpPonte As clsGiunto In ponti
-                .ponti.Add(tmpPonte.clone)
+            For Each ponte As clsGiunto In ponti
+                .ponti.Add(ponte.clone)
             Next
             .pavimento = pavimento.Clone
             .muro = muro.Clone
@@ -76,7 +76,7 @@ Partial Public Class ClsTerra
             .terra = terra.Clone
             .CalcLs()
         End With
-        Return tmpRet
+        Return copia
     End Function
     Public Property Vvent As Double
         Get
@@ -266,12 +266,12 @@ Partial Public Class ClsTerra
     End Property
     Public Sub CalcLsRif(ByVal bAnno As Byte)
         If ambConf = 1 Then
-            Dim tmp1 As Double = pavSosp(0) * ZenvozoRif.Urif(bAnno, 2)
-            Dim tmp2 As Double = pavimento(0) * mUbf + Z * P * mUbw + H * mP * muro.U + mHV
+            Dim Ub As Double = pavSosp(0) * ZenvozoRif.Urif(bAnno, 2)
+            Dim Us As Double = pavimento(0) * mUbf + Z * P * mUbw + H * mP * muro.U + mHV
             ' The suspended floor and the path below it combine in series as
-            ' tmp1·tmp2/(tmp1+tmp2). Example: 20 and 30 give 600/50 = 12. A zero sum yields 0
+            ' Ub·Us/(Ub+Us). Example: 20 and 30 give 600/50 = 12. A zero sum yields 0
             ' instead of a division by zero.
-            If tmp1 + tmp2 > 0 Then mHgRif = (tmp1 * tmp2) / (tmp1 + tmp2) Else mHgRif = 0.0
+            If Ub + Us > 0 Then mHgRif = (Ub * Us) / (Ub + Us) Else mHgRif = 0.0
         Else
             mHgRif = pavimento(0) * ZenvozoRif.Urif(bAnno, 2) + Z * P * ZenvozoRif.Urif(bAnno, 1)
         End If
@@ -279,9 +279,9 @@ Partial Public Class ClsTerra
     Public Sub CalcLsClass()
         If ambConf = 1 Then
             ' This is the same series formula as CalcLsRif, with the year index fixed at 1.
-            Dim tmp1 As Double = pavSosp(0) * ZenvozoRif.Urif(1, 2)
-            Dim tmp2 As Double = pavimento(0) * mUbf + Z * P * mUbw + H * mP * muro.U + mHV
-            If tmp1 + tmp2 > 0 Then mHgClass = (tmp1 * tmp2) / (tmp1 + tmp2) Else mHgClass = 0.0
+            Dim Ub As Double = pavSosp(0) * ZenvozoRif.Urif(1, 2)
+            Dim Us As Double = pavimento(0) * mUbf + Z * P * mUbw + H * mP * muro.U + mHV
+            If Ub + Us > 0 Then mHgClass = (Ub * Us) / (Ub + Us) Else mHgClass = 0.0
         Else
             mHgClass = pavimento(0) * ZenvozoRif.Urif(1, 2) + Z * P * ZenvozoRif.Urif(1, 1)
         End If
@@ -290,8 +290,8 @@ Partial Public Class ClsTerra
         ' Hg starts from Ls, so CalcLs must have run first. Each joint adds lungh × psi. Example:
         ' 10 m × 0.1 + 5 m × 0.2 adds 2. With an empty collection, Hg equals Ls.
         mHg = mLs
-        For Each tmpPonte As clsGiunto In ponti
-            mHg += tmpPonte.lungh * tmpPonte.psi
+        For Each ponte As clsGiunto In ponti
+            mHg += ponte.lungh * ponte.psi
         Next
     End Sub
     Public ReadOnly Property Hg As Double
