@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 14 to 18: the climate of a province and a commune on the application database
+''' The climate of a province and a commune on the application database
 ''' (sample data of DATI/zenvozo.sql and DATI/datiOrari.sql).
 ''' </summary>
 Public Class ClimaTest

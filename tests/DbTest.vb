@@ -2,7 +2,7 @@ Imports System.Data.SQLite
 Imports System.IO
 
 ''' <summary>
-''' Job 19: the application database, the user folder and the user database.
+''' The application database, the user folder and the user database.
 ''' </summary>
 Public Class DbTest
     Public Sub New()

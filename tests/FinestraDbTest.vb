@@ -2,7 +2,7 @@ Imports System.Data.SQLite
 Imports System.IO
 
 ''' <summary>
-''' Jobs 12, 13, 24 and 25: windows on a climate, with the glazing tables of DATI/zenvozo.db, saved
+''' Windows on a climate, with the glazing tables of DATI/zenvozo.db, saved
 ''' to and opened from the user database, and imported from an Access catalogue.
 ''' </summary>
 Public Class FinestraDbTest

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 10 to 13: windows. Without a climate a window has no database: geometry and U only.
+''' Windows. Without a climate a window has no database: geometry and U only.
 ''' </summary>
 Public Class FinestraTest
     ''' <summary>

@@ -2,7 +2,7 @@ Imports System.Data.SQLite
 Imports System.IO
 
 ''' <summary>
-''' Jobs 20 to 23 and 26: walls, materials and ground records in the user database, materials
+''' Walls, materials and ground records in the user database, materials
 ''' from the norm catalogue of DATI/zenvozo.db and from Access catalogues.
 ''' </summary>
 Public Class ParetiTest

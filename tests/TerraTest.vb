@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 8 and 9: ground-contact floor (clsControTerra) and ground floor of a building (ClsTerra).
+''' Ground-contact floor (clsControTerra) and ground floor of a building (ClsTerra).
 ''' Floor of 100 m², perimeter 40 m, 0.3 m thick with U 0.5, soil type 1 (lambda 1.5).
 ''' </summary>
 Public Class TerraTest

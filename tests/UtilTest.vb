@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 1 to 7: utilities and reference values, no database.
+''' Utilities and reference values, no database.
 ''' </summary>
 Public Class UtilTest
     <Fact>
