@@ -278,7 +278,7 @@ Public Class ClsClima
         '-irr.diret,irr.diff. - irrigazione
         '-irr oraria max
 
-        Dim i, iHora, iGiorno, iDays, j, m As Integer
+        Dim i, iHora, iDays, j, m As Integer
         Dim Td, Pd, rD, rDiff, Vd As Double
         mVventM = 0
         m = 1
@@ -296,7 +296,6 @@ Public Class ClsClima
 
             ' iHora is never reset, so each month continues from where the previous one ended.
             For i = 1 To iDays
-                iGiorno += 1
                 For j = 1 To 24
                     iHora += 1
                     Td += mTempOra(iHora)
