@@ -225,8 +225,8 @@ Public NotInheritable Class ZenvozoIO
     ''' matching row. With none, rd.Read returns False and the first field read throws.
     ''' </summary>
     Public Shared Sub ApriMaterialeMdb(ByRef mat As ClsMateriale, ByVal ID As Integer, ByRef cnn As OleDbConnection)
-        Dim cmd As New OleDb.OleDbCommand
-        Dim rd As OleDb.OleDbDataReader
+        Dim cmd As New OleDbCommand
+        Dim rd As OleDbDataReader
         Dim sel As String
 
 
